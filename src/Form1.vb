@@ -347,37 +347,47 @@ Partial Class Form1
 
         ' The condition is only checked at the top, so after Stop or a disconnect the current
         ' four-step cycle still runs to its end. That can take up to 4 x m_speed ms.
+        ' The buttons are lit on the UI thread with BeginInvoke: Invoke would wait for the UI
+        ' thread, which Stop and the form's closing hold while they wait for this thread to end.
         While m_Tester And m_Connected
 
             unetat = &H10
             FT_Write_Bytes(My_FT_Handle, unetat, 1, Written)
 
-            ButEst.BackColor = Color.OrangeRed
+            ButEst.BeginInvoke(New MethodInvoker(Sub() ButEst.BackColor = Color.OrangeRed))
             Sleep(m_speed)
-            ButEst.BackColor = SystemColors.Control
-            ButEst.UseVisualStyleBackColor = True
+            ButEst.BeginInvoke(New MethodInvoker(Sub()
+                                                     ButEst.BackColor = SystemColors.Control
+                                                     ButEst.UseVisualStyleBackColor = True
+                                                 End Sub))
 
 
             unetat = &H40
             FT_Write_Bytes(My_FT_Handle, unetat, 1, Written)
-            ButNord.BackColor = Color.LightGreen
+            ButNord.BeginInvoke(New MethodInvoker(Sub() ButNord.BackColor = Color.LightGreen))
             Sleep(m_speed)
-            ButNord.BackColor = SystemColors.Control
-            ButNord.UseVisualStyleBackColor = True
+            ButNord.BeginInvoke(New MethodInvoker(Sub()
+                                                      ButNord.BackColor = SystemColors.Control
+                                                      ButNord.UseVisualStyleBackColor = True
+                                                  End Sub))
 
             unetat = &H20
             FT_Write_Bytes(My_FT_Handle, unetat, 1, Written)
-            ButOuest.BackColor = Color.OrangeRed
+            ButOuest.BeginInvoke(New MethodInvoker(Sub() ButOuest.BackColor = Color.OrangeRed))
             Sleep(m_speed)
-            ButOuest.BackColor = SystemColors.Control
-            ButOuest.UseVisualStyleBackColor = True
+            ButOuest.BeginInvoke(New MethodInvoker(Sub()
+                                                       ButOuest.BackColor = SystemColors.Control
+                                                       ButOuest.UseVisualStyleBackColor = True
+                                                   End Sub))
 
             unetat = &H80
             FT_Write_Bytes(My_FT_Handle, unetat, 1, Written)
-            ButSud.BackColor = Color.LightGreen
+            ButSud.BeginInvoke(New MethodInvoker(Sub() ButSud.BackColor = Color.LightGreen))
             Sleep(m_speed)
-            ButSud.BackColor = SystemColors.Control
-            ButSud.UseVisualStyleBackColor = True
+            ButSud.BeginInvoke(New MethodInvoker(Sub()
+                                                     ButSud.BackColor = SystemColors.Control
+                                                     ButSud.UseVisualStyleBackColor = True
+                                                 End Sub))
 
         End While
 
@@ -388,8 +398,10 @@ Partial Class Form1
     End Sub
     Private Sub TestButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TestButton.Click
         If m_Tester = True Then
-            ' Only the flag is cleared. The thread exits after finishing its current cycle.
+            ' The thread finishes its current cycle and clears the outputs before the buttons come
+            ' back, so a direction clicked next neither meets a colour the cycle set nor is cleared.
             m_Tester = False
+            TrdLEDS.Join()
             TestButton.Text = "Tester"
 
             Connectbutton.Enabled = True
@@ -419,6 +431,15 @@ Partial Class Form1
             TestButton.Text = "Stop"
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' The test sequence lights the buttons through their window handles, so it ends its cycle
+    ''' as on Stop before the form and its handles are gone.
+    ''' </summary>
+    Private Sub Form1_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+        m_Tester = False
+        If TrdLEDS IsNot Nothing Then TrdLEDS.Join()
     End Sub
 
     Private Sub TrackBar1_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBar1.Scroll

@@ -62,9 +62,8 @@ Public Class Form1Tests
         Dim before As Integer = Outputs().Length
         m_form.TestButton.PerformClick()
         Threading.Thread.Sleep(milliseconds)
-        m_form.TestButton.PerformClick()
         Dim steps As Integer = Outputs().Length - before
-        WaitFor(Function() Outputs().Last() = "&H00")
+        m_form.TestButton.PerformClick()
         Return steps
     End Function
 
@@ -122,17 +121,34 @@ Public Class Form1Tests
     <Test>
     Public Sub TestCyclesTheOutputsUntilStopped()
         ClickThroughMessages(m_form.Connectbutton)
+        Dim lightingThreads As New Collections.Concurrent.ConcurrentBag(Of Threading.Thread)
+        For Each direction In {m_form.ButNord, m_form.ButSud, m_form.ButEst, m_form.ButOuest}
+            AddHandler direction.BackColorChanged, Sub() lightingThreads.Add(Threading.Thread.CurrentThread)
+        Next
         m_form.TestButton.PerformClick()
-        WaitFor(Function() Outputs().Length >= 9)
+        ' Up to North in the second cycle, whose light is on when Stop is clicked.
+        WaitFor(Function() Outputs().Length >= 11)
 
         Assert.That(Outputs().Skip(5).Take(4), [Is].EqualTo({"&H10", "&H40", "&H20", "&H80"}))
+        Assert.That(lightingThreads, [Is].Not.Empty.And.All.SameAs(Threading.Thread.CurrentThread))
         Assert.That(m_form.TestButton.Text, [Is].EqualTo("Stop"))
         Assert.That(DirectionAndTestEnabled().Take(4).Concat({m_form.Connectbutton.Enabled}), [Is].All.False)
 
         m_form.TestButton.PerformClick()
-        WaitFor(Function() Outputs().Last() = "&H00")
+        Assert.That(Outputs().Last(), [Is].EqualTo("&H00"))
         Assert.That(m_form.TestButton.Text, [Is].EqualTo("Tester"))
         Assert.That(DirectionAndTestEnabled().Concat({m_form.Connectbutton.Enabled}), [Is].All.True)
+
+        ' The message loop runs the colour changes that the cycle queued before it takes a click.
+        Application.DoEvents()
+        m_form.ButNord.PerformClick()
+        Assert.That(Outputs().Last(), [Is].EqualTo("&H40"))
+        Assert.That(m_form.ButNord.BackColor, [Is].EqualTo(Color.LightGreen))
+
+        ' Closing the form ends a running sequence as Stop does.
+        m_form.TestButton.PerformClick()
+        m_form.Close()
+        Assert.That(Outputs().Last(), [Is].EqualTo("&H00"))
     End Sub
 
     <Test>
