@@ -4,14 +4,14 @@
 ''' </summary>
 Module FTD2XX
 
-    ' FT_ListDevices with FT_LIST_NUMBER_ONLY: the number of attached devices comes back in arg1.
-    Public Declare Function FT_GetNumberOfDevices Lib "FTD2XX.DLL" Alias "FT_ListDevices" (ByRef arg1 As Integer, ByVal arg2 As String, ByVal dwFlags As Integer) As Integer
+    ' FT_ListDevices with FT_LIST_NUMBER_ONLY: deviceCount receives the number of attached devices.
+    Public Declare Function FT_GetNumberOfDevices Lib "FTD2XX.DLL" Alias "FT_ListDevices" (ByRef deviceCount As Integer, ByVal unused As String, ByVal dwFlags As Integer) As Integer
 
-    ' FT_ListDevices with FT_LIST_BY_INDEX: the serial number or description of device arg1,
-    ' NUL-terminated, is written into the buffer arg2.
-    Public Declare Function FT_GetDeviceString Lib "FTD2XX.DLL" Alias "FT_ListDevices" (ByVal arg1 As Integer, ByRef arg2 As String, ByVal dwFlags As Integer) As Integer
+    ' FT_ListDevices with FT_LIST_BY_INDEX: the serial number or description of the device at
+    ' deviceIndex, NUL-terminated, is written into buffer.
+    Public Declare Function FT_GetDeviceString Lib "FTD2XX.DLL" Alias "FT_ListDevices" (ByVal deviceIndex As Integer, ByRef buffer As String, ByVal dwFlags As Integer) As Integer
 
-    Public Declare Function FT_OpenByDescription Lib "FTD2XX.DLL" Alias "FT_OpenEx" (ByVal arg1 As String, ByVal arg2 As Integer, ByRef ftHandle As Integer) As Integer
+    Public Declare Function FT_OpenByDescription Lib "FTD2XX.DLL" Alias "FT_OpenEx" (ByVal description As String, ByVal dwFlags As Integer, ByRef ftHandle As Integer) As Integer
 
     Public Declare Function FT_SetBitMode Lib "FTD2XX.DLL" (ByVal ftHandle As Integer, ByVal ucMask As Byte, ByVal ucEnable As Byte) As Integer
 

@@ -21,28 +21,28 @@ Module FTD2XX
         Return devices.Split(";"c)
     End Function
 
-    Public Function FT_GetNumberOfDevices(ByRef arg1 As Integer, ByVal arg2 As String, ByVal dwFlags As Integer) As Integer
-        arg1 = AttachedDevices().Length
+    Public Function FT_GetNumberOfDevices(ByRef deviceCount As Integer, ByVal unused As String, ByVal dwFlags As Integer) As Integer
+        deviceCount = AttachedDevices().Length
         Return FT_OK
     End Function
 
-    Public Function FT_GetDeviceString(ByVal arg1 As Integer, ByRef arg2 As String, ByVal dwFlags As Integer) As Integer
+    Public Function FT_GetDeviceString(ByVal deviceIndex As Integer, ByRef buffer As String, ByVal dwFlags As Integer) As Integer
         Dim devices As String() = AttachedDevices()
-        If arg1 < 0 Or arg1 >= devices.Length Then Return FT_DEVICE_NOT_FOUND
+        If deviceIndex < 0 Or deviceIndex >= devices.Length Then Return FT_DEVICE_NOT_FOUND
 
         Dim text As String
         If (dwFlags And FT_OPEN_BY_DESCRIPTION) <> 0 Then
-            text = devices(arg1)
+            text = devices(deviceIndex)
         Else
-            text = "UG" & (arg1 + 1).ToString("000000")
+            text = "UG" & (deviceIndex + 1).ToString("000000")
         End If
         ' Written over the start of the caller's buffer, NUL-terminated; the rest is left as it was.
-        arg2 = text & vbNullChar & Mid(arg2, text.Length + 2)
+        buffer = text & vbNullChar & Mid(buffer, text.Length + 2)
         Return FT_OK
     End Function
 
-    Public Function FT_OpenByDescription(ByVal arg1 As String, ByVal arg2 As Integer, ByRef ftHandle As Integer) As Integer
-        If arg2 <> FT_OPEN_BY_DESCRIPTION Or Array.IndexOf(AttachedDevices(), arg1) < 0 Then Return FT_DEVICE_NOT_FOUND
+    Public Function FT_OpenByDescription(ByVal description As String, ByVal dwFlags As Integer, ByRef ftHandle As Integer) As Integer
+        If dwFlags <> FT_OPEN_BY_DESCRIPTION Or Array.IndexOf(AttachedDevices(), description) < 0 Then Return FT_DEVICE_NOT_FOUND
         m_lastHandle = m_lastHandle + 1
         ftHandle = m_lastHandle
         OutputPins(ftHandle) = 0
